@@ -524,7 +524,7 @@ Public Class NNPingFrm
                             node_table(n).last_notified_state = 0
                             wav = node_table(n).down_wav
                             If logging_level And 4 Then
-                                Logg(datetime & ". Node " & node_table(n).ip_address & " is " & Reply_meaning)
+                                Logg(datetime & ". Node " & node_table(n).ip_address & " is" & Reply_meaning)
                             End If
                         End If
                     Else
