@@ -5,7 +5,8 @@ Namespace DorveTro
 Partial Public Class LicenseMgrForm
     Inherits System.Windows.Forms.Form
 
-    Dim ver As String
+    Dim ver As String = My.Application.Info.Version.ToString
+    Dim table As DataTable
 
     Friend WithEvents menu_exit As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents hardware_id_txt As System.Windows.Forms.TextBox
@@ -17,7 +18,7 @@ Partial Public Class LicenseMgrForm
     Friend WithEvents TransferLicenseToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents CopyHIDBtn As System.Windows.Forms.Button
 
-    Private Sub BuyNowBtn_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub BuyNowBtn_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BuyNowBtn.Click
         ' A licence that is already in place, or a confirmation code already held, blocks a new
         ' purchase request before any input is checked.
         If IsLicensed() Or Len(confirmation_code) <> 0 Then
@@ -46,7 +47,7 @@ Partial Public Class LicenseMgrForm
         End If
 
         Dim prodid As String
-        If CheckBox1.Checked Then
+        If auto_update_dis_chk.Checked Then
             prodid = "#BUNDLES-WITH-PRIMARY#"
         Else
             prodid = ""
@@ -69,7 +70,7 @@ Partial Public Class LicenseMgrForm
     End Sub
 
 
-    Private Sub CopyBtn_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub CopyBtn_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CopyAllBtn.Click
 
         Dim redmine_str As String
         Dim mgr_data As String
@@ -81,7 +82,7 @@ Partial Public Class LicenseMgrForm
 
         Dim OrgNameVal = Orgname_txt.Text
 
-        If CheckBox1.Checked Then
+        If auto_update_dis_chk.Checked Then
             mgr_data = "#BUNDLES-WITH-PRIMARY#"
         Else
             mgr_data = ""
@@ -115,7 +116,7 @@ Partial Public Class LicenseMgrForm
         Clipboard.SetText(redmine_str)
 
     End Sub
-    Private Sub AboutToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub AboutToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menu_about.Click
         MessageBox.Show("" & ver, "Fabrikam", MessageBoxButtons.OK, MessageBoxIcon.Information)
     End Sub
     ''' <summary>
@@ -125,23 +126,22 @@ Partial Public Class LicenseMgrForm
     Public Sub Internationalise()
         Me.Text = Replace(Module1.LoadResstring(1), "", "")
         GroupBox1.Text = Module1.LoadResstring(2)
-        Label1.Text = Module1.LoadResstring(3)
-        Label2.Text = Module1.LoadResstring(4)
-        Label3.Text = Module1.LoadResstring(5)
-        Label4.Text = Module1.LoadResstring(6)
+        user_name_lbl.Text = Module1.LoadResstring(3)
+        org_name_lbl.Text = Module1.LoadResstring(4)
+        hid_lbl.Text = Module1.LoadResstring(5)
+        lic_opt_lbl.Text = Module1.LoadResstring(6)
         auto_update_dis_chk.Text = Module1.LoadResstring(7)
-        Label5.Text = Module1.LoadResstring(8)
-        CopyBtn.Text = Module1.LoadResstring(61)
+        order_multiple_lbl.Text = Module1.LoadResstring(8)
+        CopyAllBtn.Text = Module1.LoadResstring(61)
         CopyHIDBtn.Text = Module1.LoadResstring(10)
         SaveBtn.Text = Module1.LoadResstring(11)
         menu_file.Text = Module1.LoadResstring(12)
-        menu_help.Text = Module1.LoadResstring(13)
         menu_about.Text = LoadResstring(14)
         menu_exit.Text = Module1.LoadResstring(15)
-        LinkLabel1.Text = "" & country_shortcode & ""
+        LinkLbl.Text = "" & country_shortcode & ""
         BuyNowBtn.Text = LoadResstring(37)
         TransferLicenseToolStripMenuItem.Text = LoadResstring(38)
-        ToolStripMenuItem1.Text = LoadResstring(39)
+        menu_open_folder.Text = LoadResstring(39)
         menu_open_folder.Text = Module1.LoadResstring(60)
     End Sub
 
@@ -152,12 +152,12 @@ Partial Public Class LicenseMgrForm
     ''' </summary>
     Public Sub PopulateFile1(ByVal path As String, ByVal pathpattern As String)
         If My.Computer.FileSystem.DirectoryExists(path) Then
-            ListBox1.Items.Clear()
+            File1_lst.Items.Clear()
 
             For Each foundFile As String In My.Computer.FileSystem.GetFiles( _
                 path, FileIO.SearchOption.SearchTopLevelOnly, pathpattern)
 
-                ListBox1.Items.Add(foundFile)
+                File1_lst.Items.Add(foundFile)
             Next
 
         Else
@@ -166,7 +166,21 @@ Partial Public Class LicenseMgrForm
 
     End Sub
 
-    Private Sub ToolStripMenuItem1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    ''' <summary>
+    ''' Lists the licence key files installed in the program's folder.
+    ''' </summary>
+    Public Sub InitFileControls()
+        PopulateFile1(My.Application.Info.DirectoryPath, "*.lic")
+    End Sub
+
+    ''' <summary>
+    ''' Lists the licence files installed in the user licence folder.
+    ''' </summary>
+    Public Sub PopulateFile2()
+        PopulateFile1(GetNetworkNotepadUserApplicationDataFolder(), "*.notepad")
+    End Sub
+
+    Private Sub ToolStripMenuItem1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menu_open_folder.Click
         System.Diagnostics.Process.Start(AppDomain.CurrentDomain.BaseDirectory)
     End Sub
 End Class

@@ -12,7 +12,7 @@ Partial Public Class LicenseMgrForm
 
 #Region "Open, Log and Modal Windows"
 
-    Private Sub TransferLicenseToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub TransferLicenseToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles TransferLicenseToolStripMenuItem.Click
 
         Dim code_body As String
         Dim check_character As String
@@ -80,10 +80,10 @@ Partial Public Class LicenseMgrForm
         LogAction("ACITVATION URL: " & logged_url)
 
         ' Finally, redirect the user to the website - to transfer the license.
-        RedirectForm.Text = Module1.LoadResstring(52)
-        RedirectForm.Message = Module1.LoadResstring(46)
-        RedirectForm.TargetUrl = URL
-        RedirectForm.ShowDialog()
+        URLFrm.Text = Module1.LoadResstring(52)
+        URLFrm.Message = Module1.LoadResstring(46)
+        URLFrm.URL = URL
+        URLFrm.ShowDialog()
 
         MessageBox.Show(Module1.LoadResstring(53), My.Resources.application_modal_box_title, MessageBoxButtons.OK, MessageBoxIcon.Information)
         Application.Restart()
@@ -108,7 +108,7 @@ Partial Public Class LicenseMgrForm
         End If
     End Function
 
-    Private Sub ReactivateLicenseToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub ReactivateLicenseToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ReactivateLicenseToolStripMenuItem.Click
 
         ' Reactivation is only offered when no valid license is present.
         If CheckLicense() Then
@@ -130,7 +130,7 @@ Partial Public Class LicenseMgrForm
             ReactivateLicenseToolStripMenuItem.Enabled = False
 
             LogAction("Transfer and renew license in progress...  ali_alpha_numerics_key detected! " _
-                      & Licensing.ValueProvider.TransferLicense() & ":" & alphanum_licence_key)
+                      & Licensing.LicenseManager2.TransferLicense() & ":" & alphanum_licence_key)
 
             ' The stored confirmation code is cleared only after the key activated.
             SaveSetting("Nmans_Lic_Code", "num1", My.Resources.confirmation_code, "")
@@ -183,6 +183,61 @@ Partial Public Class LicenseMgrForm
         End While
 
     End Sub
+
+    ''' <summary>
+    ''' Each installed licence key file is handed to the licence engine; the form is licensed when
+    ''' the engine accepted one.
+    ''' </summary>
+    Function LicenseInstalled() As Boolean
+        InitFileControls()
+        For Each licence_file As Object In File1_lst.Items
+            Try
+                Licensing.LicenseManager2.readFromFile(licence_file.ToString)
+            Catch ex As Exception
+                LogAction("Licence file not read: " & licence_file.ToString)
+            End Try
+        Next
+        Return Licensing.LicenseManager2.Licensed
+    End Function
+
+    Function IsLicensed() As Boolean
+        Return Licensing.LicenseManager2.Licensed
+    End Function
+
+    Function CheckLicense() As Boolean
+        Return LicenseInstalled()
+    End Function
+
+    Function LicenseExpires() As Boolean
+        Return Licensing.LicenseManager2.UsingEvaluation
+    End Function
+
+    Function LicenseExpiryDate() As Date
+        If Licensing.LicenseManager2.startUpMode = Licensing.TrialLimit.Runtime_Minutes Then
+            Return Licensing.LicenseManager2.trialStartDate.AddMinutes(Licensing.LicenseManager2.trialDays)
+        End If
+        Return Licensing.LicenseManager2.trialStartDate.AddDays(Licensing.LicenseManager2.trialDays)
+    End Function
+
+    Function ActivateLicenseKey(ByVal key As String) As Boolean
+        Return Licensing.LicenseManager2.ValidateCode(key)
+    End Function
+
+    ''' <summary>
+    ''' Transferring invalidates this machine's licence; the engine answers with the confirmation
+    ''' code, or with nothing.
+    ''' </summary>
+    Function ConfirmationCode() As String
+        Return Licensing.LicenseManager2.TransferLicense()
+    End Function
+
+    Function GetHardwareId() As String
+        Return Licensing.LicenseManager2.GetHardwareID()
+    End Function
+
+    Function FeatureDescriptions() As SortedList
+        Return Licensing.LicenseManager2.trialInfo
+    End Function
 
     Sub LogAction(ByVal message As String)
         Dim file As System.IO.FileStream
@@ -268,9 +323,9 @@ Partial Public Class LicenseMgrForm
 
 #End Region
 
-    Private Sub CopyHIDBtn_Click(sender As Object, e As EventArgs)
+    Private Sub CopyHIDBtn_Click(sender As Object, e As EventArgs) Handles CopyHIDBtn.Click
         ' Clipboard.SetText throws if the label text is empty.
-        System.Windows.Forms.Clipboard.SetText(HIDLabel.Text)
+        System.Windows.Forms.Clipboard.SetText(hardware_id_txt.Text)
     End Sub
 
 End Class

@@ -1,4 +1,5 @@
 Namespace DorveTro
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class LicenseMgrForm
     Inherits System.Windows.Forms.Form
 
@@ -63,7 +64,7 @@ Partial Class LicenseMgrForm
         '
         Me.menu_install_lic.Name = "menu_install_lic"
         Me.menu_install_lic.Size = New System.Drawing.Size(236, 22)
-        Me.menu_install_lic.Text = ""
+        Me.menu_install_lic.Text = "Install License"
         '
         'menu_open_folder
         '
@@ -337,6 +338,24 @@ Partial Class LicenseMgrForm
         Me.PerformLayout()
 
     End Sub
+    Friend WithEvents MenuStrip1 As System.Windows.Forms.MenuStrip
+    Friend WithEvents menu_file As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menu_install_lic As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menu_about As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents order_multiple_lbl As System.Windows.Forms.Label
+    Friend WithEvents GroupBox1 As System.Windows.Forms.GroupBox
+    Friend WithEvents File1_lst As System.Windows.Forms.ListBox
+    Friend WithEvents lic_opt_lbl As System.Windows.Forms.Label
+    Friend WithEvents CopyAllBtn As System.Windows.Forms.Button
+    Friend WithEvents hid_lbl As System.Windows.Forms.Label
+    Friend WithEvents org_name_lbl As System.Windows.Forms.Label
+    Friend WithEvents user_name_lbl As System.Windows.Forms.Label
+    Friend WithEvents GroupBox2 As System.Windows.Forms.GroupBox
+    Friend WithEvents SerLbl As System.Windows.Forms.Label
+    Friend WithEvents StatusLbl As System.Windows.Forms.Label
+    Friend WithEvents BuyNowBtn As System.Windows.Forms.Button
+    Friend WithEvents LinkLbl As System.Windows.Forms.LinkLabel
+    Friend WithEvents SaveFileDialog1 As System.Windows.Forms.SaveFileDialog
 
 End Class
 End Namespace

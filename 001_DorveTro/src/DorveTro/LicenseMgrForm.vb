@@ -10,7 +10,7 @@ Namespace DorveTro
 Partial Public Class LicenseMgrForm
     Inherits System.Windows.Forms.Form
 
-    Dim arg() As String
+    Dim arg(10) As String
     Dim argn As Integer
     Dim confirmation_code As String
     Dim ali_user_name As String
@@ -19,23 +19,23 @@ Partial Public Class LicenseMgrForm
     Friend WithEvents OpenFileDialog1 As System.Windows.Forms.OpenFileDialog
 
 
-    Private Sub LicenseMgrForm_Shown(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub LicenseMgrForm_Shown(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Shown
 
         ' Runs only when a confirmation code is set; an empty or Nothing code has length 0 and
         ' skips the whole page.
         If Len(confirmation_code) > 0 Then
 
-            ali_user_name = GetSetting("", "", "", "")
-            ali_organisation = GetSetting("", "", "", "")
+            ali_user_name = GetSetting("Nmans_Lic_Code", "num1", My.Resources.ali_user_name, "")
+            ali_organisation = GetSetting("Nmans_Lic_Code", "num1", My.Resources.ali_organisation, "")
             ' The stored feature bits must be numeric text, because CInt throws on anything else.
-            ali_feature_bits = CInt(GetSetting("", "", "", ""))
+            ali_feature_bits = CInt(GetSetting("Nmans_Lic_Code", "num1", My.Resources.selected_license_feature_bits, ""))
 
-            My.Forms.ConfirmationForm.Text = Module1.LoadResstring(45)
-            My.Forms.ConfirmationForm.Caption = Module1.LoadResstring(46)
+            My.Forms.URLFrm.Text = Module1.LoadResstring(45)
+            My.Forms.URLFrm.Message = Module1.LoadResstring(46)
             ' Each stored value is URL-encoded so spaces or '&' in a name cannot split the query
             ' string.
-            My.Forms.ConfirmationForm.Url = "" & Module1.GetLanguageCode() & "" & UrlEncode(ali_user_name) & "" & UrlEncode(ali_organisation) & "" & UrlEncode(ali_feature_bits.ToString) & "" & UrlEncode(confirmation_code)
-            My.Forms.ConfirmationForm.ShowDialog()
+            My.Forms.URLFrm.URL = "" & Module1.GetLanguageCode() & "" & UrlEncode(ali_user_name) & "" & UrlEncode(ali_organisation) & "" & UrlEncode(ali_feature_bits.ToString) & "" & UrlEncode(confirmation_code)
+            My.Forms.URLFrm.ShowDialog()
 
         End If
 
@@ -125,7 +125,7 @@ Partial Public Class LicenseMgrForm
     End Function
 
 
-    Private Sub InstallALicenseToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub InstallALicenseToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menu_install_lic.Click
 
         Dim FileToCopy As String
 
@@ -156,10 +156,10 @@ Partial Public Class LicenseMgrForm
         Try
             PopulateFile1(GetNetworkNotepadUserApplicationDataFolder(), "NexusNetwork.notepad")
 
-            For t As Integer = 0 To lstLicensesAvalaibles.Items.Count - 1
+            For t As Integer = 0 To File1_lst.Items.Count - 1
                 ' Overwrite is True, so an earlier set-aside copy of the same name is replaced. A
                 ' failure here still lets the install below run.
-                My.Computer.FileSystem.MoveFile(lstLicensesAvalaibles.Items(t).ToString, Strings.Left(lstLicensesAvalaibles.Items(t).ToString, InStrRev(lstLicensesAvalaibles.Items(t).ToString, ".")) & "", True)
+                My.Computer.FileSystem.MoveFile(File1_lst.Items(t).ToString, Strings.Left(File1_lst.Items(t).ToString, InStrRev(File1_lst.Items(t).ToString, ".")) & "", True)
             Next
 
         Catch ex As Exception
@@ -184,7 +184,7 @@ Partial Public Class LicenseMgrForm
     ''' <summary>
     ''' End stops the process at once without raising form closing events.
     ''' </summary>
-    Private Sub ExitToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ExitToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menu_exit.Click
         End
     End Sub
 
@@ -192,7 +192,7 @@ Partial Public Class LicenseMgrForm
     ''' <summary>
     ''' License registration form dealing buying a license through the website
     ''' </summary>
-    Private Sub LinkLbl_LinkClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs)
+    Private Sub LinkLbl_LinkClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles LinkLbl.LinkClicked
         Dim str As String = "http://www.license-shop.example/licenses_administration/buy-single-user-17-dollars.php?lang=" & Module1.country_shortcode
 
         Try

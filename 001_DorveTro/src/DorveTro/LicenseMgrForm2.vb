@@ -6,7 +6,7 @@ Partial Public Class LicenseMgrForm
     ''' Sets the form up for one of three states: a licence is installed, a confirmation code is
     ''' stored but no licence is installed, or neither.
     ''' </summary>
-    Private Sub LicenseMgrForm_Load(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub LicenseMgrForm_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim newRow As DataRow
         Dim i As Integer
         Dim arg As String
@@ -29,74 +29,59 @@ Partial Public Class LicenseMgrForm
 
         Internationalise()
 
-        confirmation_code = LoadRegistryString("", "", "", "")
+        confirmation_code = LoadRegistryString("Nmans_Lic_Code", "num1", My.Resources.confirmation_code, "")
         If LicenseInstalled() Then
-            ActivateBtn.Enabled = False
-            ActivateBtn.Visible = False
             GroupBox2.Text = LoadResstring(40)
-            LicenseLbl.Visible = True
-            InfoLbl.Visible = False
-            TrialLbl.Visible = False
-            ActivateLicenseToolStripMenuItem.Enabled = False
+            StatusLbl.Visible = True
             ReactivateLicenseToolStripMenuItem.Visible = False
             Username_txt.Enabled = False
-            organisation_txt.Enabled = False
-            feature_chk.Enabled = False
+            Orgname_txt.Enabled = False
+            auto_update_dis_chk.Enabled = False
 
             ReadLicenseFeatures()
             Username_txt.Text = ali_user_name
-            organisation_txt.Text = ali_organisation
+            Orgname_txt.Text = ali_organisation
 
             If (ali_feature_bits And 1) <> 0 Then
-                feature_chk.Checked = True
+                auto_update_dis_chk.Checked = True
             Else
-                feature_chk.Checked = False
+                auto_update_dis_chk.Checked = False
             End If
 
             If LicenseExpires() Then
-                ExtendLicenseToolStripMenuItem.Enabled = False
-                LicenseLbl.Text = LoadResstring(41) & "" & LoadResstring(42) & "" & LicenseExpiryDate().ToString
+                StatusLbl.Text = LoadResstring(41) & "" & LoadResstring(42) & "" & LicenseExpiryDate().ToString
             Else
-                ExtendLicenseToolStripMenuItem.Enabled = True
-                LicenseLbl.Text = LoadResstring(43)
+                StatusLbl.Text = LoadResstring(43)
             End If
         Else
             TransferLicenseToolStripMenuItem.Enabled = False
 
             If Len(confirmation_code) > 0 Then
-                ActivateBtn.Enabled = False
-                ActivateBtn.Visible = False
                 GroupBox2.Text = LoadResstring(40)
                 StatusLbl.Visible = True
                 StatusLbl.Text = LoadResstring(44)
-                InfoLbl.Visible = False
-                TrialLbl.Visible = False
-                ActivateLicenseToolStripMenuItem.Enabled = False
-                InstallLicenseToolStripMenuItem.Visible = True
-                InstallLicenseToolStripMenuItem.Enabled = True
+                menu_install_lic.Visible = True
+                menu_install_lic.Enabled = True
                 Username_txt.Enabled = False
-                organisation_txt.Enabled = False
-                feature_chk.Enabled = False
+                Orgname_txt.Enabled = False
+                auto_update_dis_chk.Enabled = False
             Else
                 BuyNowBtn.Enabled = True
-                ActivateBtn.Visible = True
                 GroupBox2.Text = ""
-                LicenseLbl.Visible = False
-                InfoLbl.Visible = True
+                StatusLbl.Visible = False
                 LinkLbl.Visible = True
-                ActivateLicenseToolStripMenuItem.Enabled = True
                 ReactivateLicenseToolStripMenuItem.Visible = False
-                InstallLicenseToolStripMenuItem.Enabled = False
+                menu_install_lic.Enabled = False
                 Username_txt.Enabled = True
-                organisation_txt.Enabled = True
-                feature_chk.Enabled = True
+                Orgname_txt.Enabled = True
+                auto_update_dis_chk.Enabled = True
             End If
 
-            Username_txt.Text = LoadRegistryString("", "", "", "")
-            organisation_txt.Text = LoadRegistryString("", "", "", "")
+            Username_txt.Text = LoadRegistryString("Nmans_Lic_Code", "num1", My.Resources.ali_user_name, "")
+            Orgname_txt.Text = LoadRegistryString("Nmans_Lic_Code", "num1", My.Resources.ali_organisation, "")
             ' Val returns 0 for text that is not numeric, so a missing or invalid value leaves the
             ' box unchecked. Only the lowest bit is tested.
-            feature_chk.Checked = (CInt(Val(LoadRegistryString("", "", "", ""))) And 1) = 1
+            auto_update_dis_chk.Checked = (CInt(Val(LoadRegistryString("Nmans_Lic_Code", "num1", My.Resources.selected_license_feature_bits, ""))) And 1) = 1
         End If
 
         table = New DataTable
@@ -124,10 +109,10 @@ Partial Public Class LicenseMgrForm
 
         ' A value that is not numeric counts as 0 and hides the serial number.
         If Val(LoadRegistryString("", "", "", "")) > 0 Then
-            serialno_lbl.Text = "" & serialno()
-            serialno_lbl.Visible = True
+            SerLbl.Text = "" & serialno()
+            SerLbl.Visible = True
         Else
-            serialno_lbl.Text = ""
+            SerLbl.Text = ""
             SerLbl.Visible = True
         End If
 
@@ -196,11 +181,10 @@ Partial Public Class LicenseMgrForm
                         Try
                             PopulateFile1(My.Application.Info.DirectoryPath, "*.lic")
 
-                            ' Item i of installedProduct_lst is paired with item i of File1_lst,
-                            ' so both lists must have the same order and length. A failure here
+                            ' Each key file in File1_lst is copied beside itself. A failure here
                             ' only shows a message, and the main copy below still runs.
-                            For i = 0 To installedProduct_lst.Items.Count - 1
-                                My.Computer.FileSystem.CopyFile(installedProduct_lst.Items(i).ToString, Microsoft.VisualBasic.Left(File1_lst.Items(i).ToString, InStrRev(installedProduct_lst.Items(i).ToString, ".lic")) & "", True)
+                            For i = 0 To File1_lst.Items.Count - 1
+                                My.Computer.FileSystem.CopyFile(File1_lst.Items(i).ToString, Microsoft.VisualBasic.Left(File1_lst.Items(i).ToString, InStrRev(File1_lst.Items(i).ToString, ".lic")) & "", True)
                             Next
 
                         Catch ex As Exception

@@ -20,6 +20,44 @@ Namespace DorveTro
         Public memresstring As Object = New String(61) {}
         Public country_shortcode
         Public lang
+        Dim language_code As String
+
+        ''' <summary>
+        ''' Loads the texts of the language lang into the slots from lang.lng beside the program.
+        ''' Each line is index=text; the keys code and country give the language code and the
+        ''' country short code.
+        ''' </summary>
+        Public Sub InitSheet()
+            Dim parts() As String
+            For Each line As String In IO.File.ReadAllLines(IO.Path.Combine(My.Application.Info.DirectoryPath, lang & ".lng"))
+                parts = line.Split("="c)
+                If parts.Length > 1 Then
+                    Select Case parts(0)
+                        Case "code"
+                            language_code = parts(1)
+                        Case "country"
+                            country_shortcode = parts(1)
+                        Case Else
+                            memresstring(CInt(parts(0))) = line.Substring(Len(parts(0)) + 1)
+                    End Select
+                End If
+            Next
+        End Sub
+
+        Public Function GetLanguageCode() As String
+            Return language_code
+        End Function
+
+        ''' <summary>
+        ''' GetSetting that answers the default where nothing can be read.
+        ''' </summary>
+        Public Function LoadRegistryString(ByVal app As String, ByVal section As String, ByVal key As String, ByVal default_value As String) As String
+            Try
+                Return GetSetting(app, section, key, default_value)
+            Catch ex As Exception
+                Return default_value
+            End Try
+        End Function
 
         Public Function LoadResstring(myindex As Integer) As String
             ' An index outside 0 to 61 throws IndexOutOfRangeException.

@@ -19,7 +19,7 @@ Friend Class LicenseManager2
     Private Shared _trialDays As Integer
     Private Shared _startVersion As Integer
     Private Shared _currentVersion As Integer
-    Private Shared _startUpMode As TrialLicensing.TrialLimitUnit
+    Private Shared _startUpMode As TrialLimit
     Private Shared _trialStartDate As Date
     Private Shared _trialInfo As SortedList
     Private Shared _trialData As Byte()
@@ -46,7 +46,7 @@ Friend Class LicenseManager2
         _trialDays = 1
         _startVersion = 0
         _currentVersion = 1
-        _startUpMode = TrialLicensing.TrialLimitUnit.Trial_Days
+        _startUpMode = TrialLimit.Trial_Days
         ' Fresh collections are created rather than cleared, so any reference a caller took
         ' earlier through trialInfo or trialData keeps the old contents.
         _trialInfo = New SortedList()
@@ -65,6 +65,17 @@ Friend Class LicenseManager2
         ' the last handler is gone.
         _invalidateLicense = CType([Delegate].Remove(_invalidateLicense, handler), InvalidateLicenseEventHandler)
     End Sub
+
+    ''' <summary>
+    ''' Invalidates this machine's licence through the registered handlers and returns the
+    ''' confirmation code they give, or "" when none is registered.
+    ''' </summary>
+    Public Shared Function TransferLicense() As String
+        If _invalidateLicense Is Nothing Then
+            Return ""
+        End If
+        Return _invalidateLicense.Invoke()
+    End Function
 
     Public Shared Function GetHardwareID() As String
         Return LicenseHelper.mnXVjhLkuzfP()
@@ -189,7 +200,7 @@ Friend Class LicenseManager2
         _trialDays = 1
         _startVersion = 0
         _currentVersion = 1
-        _startUpMode = TrialLicensing.TrialLimitUnit.Trial_Days
+        _startUpMode = TrialLimit.Trial_Days
         ' The default trial start is the local time at which the class is first touched, not the
         ' time of installation.
         _trialStartDate = Now
@@ -323,11 +334,11 @@ Friend Class LicenseManager2
         End Set
     End Property
 
-    Public Shared Property startUpMode() As TrialLicensing.TrialLimitUnit
+    Public Shared Property startUpMode() As TrialLimit
         Get
             Return _startUpMode
         End Get
-        Set(ByVal Value As TrialLicensing.TrialLimitUnit)
+        Set(ByVal Value As TrialLimit)
             _startUpMode = Value
         End Set
     End Property

@@ -45,5 +45,68 @@ Namespace My.Resources
                 resourceCulture = value
             End Set
         End Property
+        
+        '''<summary>
+        '''  Looks up a localized string similar to ali_organisation.
+        '''</summary>
+        Friend ReadOnly Property ali_organisation() As String
+            Get
+                Return ResourceManager.GetString("ali_organisation", resourceCulture)
+            End Get
+        End Property
+        
+        '''<summary>
+        '''  Looks up a localized string similar to ali_user_name.
+        '''</summary>
+        Friend ReadOnly Property ali_user_name() As String
+            Get
+                Return ResourceManager.GetString("ali_user_name", resourceCulture)
+            End Get
+        End Property
+        
+        '''<summary>
+        '''  Looks up a localized string similar to License Manager.
+        '''</summary>
+        Friend ReadOnly Property application_modal_box_title() As String
+            Get
+                Return ResourceManager.GetString("application_modal_box_title", resourceCulture)
+            End Get
+        End Property
+        
+        '''<summary>
+        '''  Looks up a localized string similar to confirmation_code.
+        '''</summary>
+        Friend ReadOnly Property confirmation_code() As String
+            Get
+                Return ResourceManager.GetString("confirmation_code", resourceCulture)
+            End Get
+        End Property
+        
+        '''<summary>
+        '''  Looks up a localized string similar to No confirmation code was given for this licence, so it was not transferred..
+        '''</summary>
+        Friend ReadOnly Property no_confirmation_code() As String
+            Get
+                Return ResourceManager.GetString("no_confirmation_code", resourceCulture)
+            End Get
+        End Property
+        
+        '''<summary>
+        '''  Looks up a localized string similar to selected_license_feature_bits.
+        '''</summary>
+        Friend ReadOnly Property selected_license_feature_bits() As String
+            Get
+                Return ResourceManager.GetString("selected_license_feature_bits", resourceCulture)
+            End Get
+        End Property
+        
+        '''<summary>
+        '''  Looks up a localized string similar to Install a valid licence key first..
+        '''</summary>
+        Friend ReadOnly Property set_key() As String
+            Get
+                Return ResourceManager.GetString("set_key", resourceCulture)
+            End Get
+        End Property
     End Module
 End Namespace
