@@ -3,9 +3,10 @@ STUBS = stubs/lib/libuser32.so stubs/lib/libWINMM.DLL.so
 
 build: $(STUBS)
 	dotnet build stubs/NetworkNotepad/NetworkNotepad.vbproj
+	dotnet build 001_DorveTro/src/App.vbproj
 
 test: $(STUBS)
-	xvfb-run -a dotnet test 002_nnping/tests/NNPing.Tests.vbproj
+	MONO_IOMAP=all xvfb-run -a sh -c 'dotnet test 002_nnping/tests/NNPing.Tests.vbproj && dotnet test 001_DorveTro/tests/App.Tests.vbproj'
 
 stubs/lib/libuser32.so: stubs/user32.c
 	mkdir -p stubs/lib
