@@ -132,7 +132,7 @@ Partial Public Class LicenseMgrForm
         OpenFileDialog1.Title = Replace(Module1.LoadResstring(16), "", "")
         OpenFileDialog1.InitialDirectory = Application.StartupPath
         OpenFileDialog1.FileName = ""
-        OpenFileDialog1.Filter = Replace(Module1.LoadResstring(17), "", "") & "" & Module1.LoadResstring(17)
+        OpenFileDialog1.Filter = Replace(Module1.LoadResstring(17), "", "") & "|" & Module1.LoadResstring(17)
         OpenFileDialog1.DefaultExt = ""
 
         If OpenFileDialog1.ShowDialog() <> System.Windows.Forms.DialogResult.OK Then
@@ -142,16 +142,17 @@ Partial Public Class LicenseMgrForm
 
         FileToCopy = OpenFileDialog1.FileName
 
-        Dim filename As String = Strings.Right(FileToCopy, Strings.Len(FileToCopy) - InStrRev(FileToCopy, "\"))
-        ' Cuts at the first dot, so C:\x\my.key.lic gives my.notepad.
-        filename = Strings.Left(filename, InStr(filename, ".") - 1) & ".notepad"
-
-        Dim Destfilename As String = GetNetworkNotepadUserApplicationDataFolder() & "\" & filename
-
+        ' A name without a dot is refused before it is cut at the first dot below.
         If Path.GetExtension(FileToCopy) = "" Then
             MessageBox.Show("", Module1.LoadResstring(16), MessageBoxButtons.OK, MessageBoxIcon.Error)
             Exit Sub
         End If
+
+        Dim filename As String = Strings.Right(FileToCopy, Strings.Len(FileToCopy) - InStrRev(FileToCopy, Path.DirectorySeparatorChar))
+        ' Cuts at the first dot, so C:\x\my.key.lic gives my.notepad.
+        filename = Strings.Left(filename, InStr(filename, ".") - 1) & ".notepad"
+
+        Dim Destfilename As String = GetNetworkNotepadUserApplicationDataFolder() & "\" & filename
 
         Try
             PopulateFile1(GetNetworkNotepadUserApplicationDataFolder(), "NexusNetwork.notepad")
@@ -167,7 +168,7 @@ Partial Public Class LicenseMgrForm
         End Try
 
         Try
-            My.Computer.FileSystem.CopyFile(FileToCopy, Destfilename, FileIO.UIOption.AllDialogs, FileIO.UICancelOption.DoNothing)
+            FileIO.FileSystem.CopyFile(FileToCopy, Destfilename, FileIO.UIOption.AllDialogs, FileIO.UICancelOption.DoNothing)
 
             LogAction("install a new user notepad form from file dialog: " & FileToCopy)
             MessageBox.Show(Replace(Module1.LoadResstring(18), "", ""), Module1.LoadResstring(16), MessageBoxButtons.OK, MessageBoxIcon.Information)

@@ -127,19 +127,19 @@ Partial Public Class LicenseMgrForm
                 Try
                     InitFileControls()
 
-                    keyName = Microsoft.VisualBasic.Left(Command(), c - 1).Replace("", "").Replace("", "")
+                    keyName = Microsoft.VisualBasic.Left(Command(), c - 1).Replace("""", "").Replace("'", "")
 
-                    folderPos = InStrRev(keyName, "")
+                    folderPos = InStrRev(keyName, IO.Path.DirectorySeparatorChar)
                     If folderPos > 0 Then
                         keyName = Mid(keyName, folderPos + 1)
                     End If
 
-                    cutPos = InStrRev(keyName, "")
+                    cutPos = InStrRev(keyName, ".")
                     If cutPos > 0 Then
                         keyName = Microsoft.VisualBasic.Left(keyName, cutPos - 1)
                     End If
 
-                    cutPos = InStrRev(keyName, "")
+                    cutPos = InStrRev(keyName, ".")
                     If cutPos > 0 Then
                         keyName = Microsoft.VisualBasic.Left(keyName, cutPos - 1)
                         keyName = Trim(keyName)
@@ -147,7 +147,7 @@ Partial Public Class LicenseMgrForm
 
                     ' The destination is built here, before the name is cut further below, so
                     ' later cuts affect only the hardware ID check.
-                    destFile = My.Application.Info.DirectoryPath & keyName & ""
+                    destFile = My.Application.Info.DirectoryPath & IO.Path.DirectorySeparatorChar & keyName & ".lic"
 
                     ' Needs at least 10 characters so that Mid at Len - 9 starts at 1 or later.
                     ' For example, a length of 10 gives a start of 1.
@@ -174,7 +174,7 @@ Partial Public Class LicenseMgrForm
                     End If
 
                     If c > 0 Then
-                        sourceFile = Command().Replace("", "")
+                        sourceFile = Command().Replace("""", "")
 
                         MessageBox.Show(LoadResstring(28) & "" & LoadResstring(29) & "" & sourceFile & "" & LoadResstring(30) & "" & destFile & "", "License Manager Error", MessageBoxButtons.OK, MessageBoxIcon.Asterisk)
 
@@ -184,7 +184,7 @@ Partial Public Class LicenseMgrForm
                             ' Each key file in File1_lst is copied beside itself. A failure here
                             ' only shows a message, and the main copy below still runs.
                             For i = 0 To File1_lst.Items.Count - 1
-                                My.Computer.FileSystem.CopyFile(File1_lst.Items(i).ToString, Microsoft.VisualBasic.Left(File1_lst.Items(i).ToString, InStrRev(File1_lst.Items(i).ToString, ".lic")) & "", True)
+                                My.Computer.FileSystem.CopyFile(File1_lst.Items(i).ToString, Microsoft.VisualBasic.Left(File1_lst.Items(i).ToString, InStrRev(File1_lst.Items(i).ToString, ".lic")) & "bak", True)
                             Next
 
                         Catch ex As Exception
@@ -194,11 +194,11 @@ Partial Public Class LicenseMgrForm
                         ' With AllDialogs, Windows shows its own copy dialogs. If the user
                         ' cancels, ThrowException raises an exception that the outer handler
                         ' reports.
-                        My.Computer.FileSystem.CopyFile(sourceFile, destFile, FileIO.UIOption.AllDialogs, FileIO.UICancelOption.ThrowException)
+                        FileIO.FileSystem.CopyFile(sourceFile, destFile, FileIO.UIOption.AllDialogs, FileIO.UICancelOption.ThrowException)
 
                         LogAction("" & sourceFile)
 
-                        MessageBox.Show(LoadResstring(31).Replace("", ""), "License Manager Error", MessageBoxButtons.OK, MessageBoxIcon.Asterisk)
+                        MessageBox.Show(LoadResstring(31).Replace("\n", vbCrLf), "License Manager Error", MessageBoxButtons.OK, MessageBoxIcon.Asterisk)
                     End If
 
                 Catch ex As Exception
