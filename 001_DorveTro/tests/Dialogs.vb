@@ -37,12 +37,17 @@ Public Class Dialogs
     End Function
 
     Public Shared Function Find(Of T As Control)(ByVal parent As Control, ByVal name As String) As T
+        Return All(Of T)(parent).FirstOrDefault(Function(c) c.Name = name)
+    End Function
+
+    ''' <summary>Every control of type T inside parent, at any depth.</summary>
+    Public Shared Function All(Of T As Control)(ByVal parent As Control) As List(Of T)
+        Dim found As New List(Of T)
         For Each child As Control In parent.Controls
-            If child.Name = name Then Return CType(child, T)
-            Dim found As T = Find(Of T)(child, name)
-            If found IsNot Nothing Then Return found
+            If TypeOf child Is T Then found.Add(CType(child, T))
+            found.AddRange(All(Of T)(child))
         Next
-        Return Nothing
+        Return found
     End Function
 
     Public Shared Function MenuItem(ByVal form As Form, ByVal name As String) As ToolStripMenuItem

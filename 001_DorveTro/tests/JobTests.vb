@@ -112,24 +112,15 @@ Public Class JobTests
 
     ''' <summary>Answers the file dialog with the file named, and every other dialog with OK.</summary>
     Private Shared Sub Pick(ByVal form As Form, ByVal file As String)
-        If All(Of ComboBox)(form).Count = 0 Then
+        If Dialogs.All(Of ComboBox)(form).Count = 0 Then
             form.DialogResult = DialogResult.OK
             Return
         End If
-        For Each box As ComboBox In All(Of ComboBox)(form)
+        For Each box As ComboBox In Dialogs.All(Of ComboBox)(form)
             If box.DropDownStyle = ComboBoxStyle.DropDown Then box.Text = file
         Next
-        All(Of Button)(form).First(Function(b) b.Text.Replace("&", "") = "Open").PerformClick()
+        Dialogs.All(Of Button)(form).First(Function(b) b.Text.Replace("&", "") = "Open").PerformClick()
     End Sub
-
-    Private Shared Function All(Of T As Control)(ByVal parent As Control) As List(Of T)
-        Dim found As New List(Of T)
-        For Each child As Control In parent.Controls
-            If TypeOf child Is T Then found.Add(CType(child, T))
-            found.AddRange(All(Of T)(child))
-        Next
-        Return found
-    End Function
 
     <Fact>
     Public Sub L6_InstallCopiesTheLicenceIntoTheUserFolder()
@@ -176,8 +167,8 @@ Public Class JobTests
             Sub(f)
                 Dim box As PasswordDialogBox = CType(f, PasswordDialogBox)
                 For Each code As String In {"wrong", "wrong again", "secret"}
-                    All(Of TextBox)(box)(0).Text = code
-                    All(Of Button)(box).First(Function(b) b.Text = "OK").PerformClick()
+                    Dialogs.All(Of TextBox)(box)(0).Text = code
+                    Dialogs.All(Of Button)(box).First(Function(b) b.Text = "OK").PerformClick()
                     tries.Add(box.expo_delay)
                 Next
             End Sub
@@ -202,7 +193,7 @@ Public Class JobTests
         Transferred(False)
         Dim answer As Action(Of Form) =
             Sub(f)
-                If f.Text = "Reactivate License" Then All(Of TextBox)(f)(0).Text = "KEY-1"
+                If f.Text = "Reactivate License" Then Dialogs.All(Of TextBox)(f)(0).Text = "KEY-1"
                 f.DialogResult = DialogResult.OK
             End Sub
         Using dialogs As New Dialogs(answer), form As LicenseMgrForm = Dialogs.Opened()

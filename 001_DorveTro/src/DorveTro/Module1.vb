@@ -30,7 +30,7 @@ Namespace DorveTro
         Public Sub InitSheet()
             Dim parts() As String
             For Each line As String In IO.File.ReadAllLines(IO.Path.Combine(My.Application.Info.DirectoryPath, lang & ".lng"))
-                parts = line.Split("="c)
+                parts = line.Split(New Char() {"="c}, 2)
                 If parts.Length > 1 Then
                     Select Case parts(0)
                         Case "code"
@@ -38,7 +38,7 @@ Namespace DorveTro
                         Case "country"
                             country_shortcode = parts(1)
                         Case Else
-                            memresstring(CInt(parts(0))) = line.Substring(Len(parts(0)) + 1)
+                            memresstring(CInt(parts(0))) = parts(1)
                     End Select
                 End If
             Next
