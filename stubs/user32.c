@@ -45,34 +45,41 @@ int PostMessageA(int hwnd, int msg, int wParam, int lParam)
     return sent != 0;
 }
 
-/* Returns the handle of the top-level window whose title is lpWindowName: the first child of
- * that window, which is what Mono hands out as the form's Handle. The class name is ignored. */
+/* Searches the tree under window, each window before its children, for the first window whose
+ * title is name; returns that window's first child, or 0. Called with display_lock held. */
+static int find_in_tree(Window window, const char *name)
+{
+    Window root, parent, *children = NULL;
+    unsigned int count = 0, i;
+    char *title;
+    int found = 0, matches = 0;
+
+    if (XFetchName(display, window, &title) && title != NULL) {
+        matches = strcmp(title, name) == 0;
+        XFree(title);
+    }
+    if (!XQueryTree(display, window, &root, &parent, &children, &count))
+        return 0;
+    if (matches && count > 0)
+        found = (int)children[0];
+    for (i = 0; i < count && found == 0 && !matches; i++)
+        found = find_in_tree(children[i], name);
+    if (children != NULL)
+        XFree(children);
+    return found;
+}
+
+/* Returns the handle of the window whose title is lpWindowName, searched for through the whole
+ * window tree, so that it is found also inside a window manager's frame: the first child of that
+ * window, which is what Mono hands out as the form's Handle. The class name is ignored. */
 int FindWindowA(const char *lpClassName, const char *lpWindowName)
 {
-    Window root, parent, *children = NULL, *inner = NULL;
-    unsigned int count = 0, inner_count = 0, i;
-    char *name;
     int found = 0;
 
     (void)lpClassName;
     pthread_mutex_lock(&display_lock);
-    if (open_display() != NULL && lpWindowName != NULL &&
-        XQueryTree(display, DefaultRootWindow(display), &root, &parent, &children, &count)) {
-        for (i = 0; i < count && found == 0; i++) {
-            if (XFetchName(display, children[i], &name) && name != NULL) {
-                if (strcmp(name, lpWindowName) == 0 &&
-                    XQueryTree(display, children[i], &root, &parent, &inner, &inner_count)) {
-                    if (inner_count > 0)
-                        found = (int)inner[0];
-                    if (inner != NULL)
-                        XFree(inner);
-                }
-                XFree(name);
-            }
-        }
-        if (children != NULL)
-            XFree(children);
-    }
+    if (open_display() != NULL && lpWindowName != NULL)
+        found = find_in_tree(DefaultRootWindow(display), lpWindowName);
     pthread_mutex_unlock(&display_lock);
     return found;
 }
