@@ -57,6 +57,7 @@ Public Class NNPingFrm
     Dim state_transition_down As Integer
     Dim state_dead As Integer
     Public Delegate Sub loggCallback([dvalue] As String)
+    Public Delegate Sub cellCallback(ByVal row As Integer, ByVal column As Integer, ByVal value As String)
 
     Private WithEvents BS As New BuildString
     Protected Overrides Sub WndProc(ByRef m As System.Windows.Forms.Message)
@@ -435,11 +436,11 @@ Public Class NNPingFrm
         If old_ip_address = node_table(n).ip_address Then
             If newstate(n) = 0 Then
                 statusline = DataGridView1.Rows(n - 1).Cells(2).Value & "!"
-                DataGridView1.Rows(n - 1).Cells(3).Value = reply(n).RoundtripTime.ToString & "ms"
+                SetCell(n - 1, 3, reply(n).RoundtripTime.ToString & "ms")
                 node_table(n).reply_address = reply(n).Address.ToString
             Else
                 statusline = DataGridView1.Rows(n - 1).Cells(2).Value & "."
-                DataGridView1.Rows(n - 1).Cells(3).Value = "--ms"
+                SetCell(n - 1, 3, "--ms")
                 node_table(n).reply_address = ""
             End If
             ' The status column is a history with one "!" per reply and one "." per failure,
@@ -447,9 +448,9 @@ Public Class NNPingFrm
             If Len(statusline) > 60 Then
                 statusline = Microsoft.VisualBasic.Right(statusline, 60)
             End If
-            DataGridView1.Rows(n - 1).Cells(2).Value = statusline
+            SetCell(n - 1, 2, statusline)
             If node_table(n).reply_address <> "" Then
-                DataGridView1.Rows(n - 1).Cells(1).Value = node_table(n).reply_address
+                SetCell(n - 1, 1, node_table(n).reply_address)
             End If
             Reply_meaning = ""
             Reply_meaning = LookupState(newstate(n))
@@ -720,6 +721,18 @@ Public Class NNPingFrm
 
             external_arg(j) = ""
         Next
+    End Sub
+
+    ''' <summary>
+    ''' Sets one grid cell. Ping threads call this, so like Logg it is marshalled onto the UI thread:
+    ''' grid writes from several threads at once corrupt Mono's invalid-region bookkeeping.
+    ''' </summary>
+    Public Sub SetCell(ByVal row As Integer, ByVal column As Integer, ByVal value As String)
+        If DataGridView1.InvokeRequired Then
+            Me.Invoke(New cellCallback(AddressOf SetCell), New Object() {row, column, value})
+        Else
+            DataGridView1.Rows(row).Cells(column).Value = value
+        End If
     End Sub
 
     Public Sub Logg(ByVal s As String)
