@@ -50,7 +50,9 @@ Public Class NNPingJobTests
             Assert.Equal({"N 1 127.0.0.1 127.0.0.1 3 ! 0", "N 1 127.0.0.1 127.0.0.1 1 ! 0"}, NNPingRun.Copy(run.Received).GetRange(5, 2))
             run.WaitFor(Function() Has(NNPingRun.Copy(run.Errors), "up.wav 19"), "the up sound")
             run.WaitFor(Function() Has(run.Shown("log:"), "Node 127.0.0.1 is up."), "the log line")
-            run.WaitFor(Function() run.Shown("icons:")(0).EndsWith("ffc80000 ffe6c800 ff00a000"), "yellow, then green")
+            ' A reply from 127.0.0.1 can land before or after the same tick reads the table, so the
+            ' one-tick yellow on the way up may be skipped; the icon only has to turn green again.
+            run.WaitFor(Function() run.Shown("icons:")(0).EndsWith("ffc80000 ff00a000") OrElse run.Shown("icons:")(0).EndsWith("ffc80000 ffe6c800 ff00a000"), "green again")
         End Using
     End Sub
 
