@@ -3,9 +3,9 @@
  * Built as libWINMM.DLL.so, the name under which Mono looks for "WINMM.DLL". */
 #include <stdio.h>
 
-long sndPlaySoundA(const char *lpszSoundName, long uFlags)
+int sndPlaySoundA(const char *lpszSoundName, unsigned int uFlags)
 {
-    fprintf(stderr, "sndPlaySound %s %ld\n", lpszSoundName ? lpszSoundName : "(null)", uFlags);
+    fprintf(stderr, "sndPlaySound %s %u\n", lpszSoundName ? lpszSoundName : "(null)", uFlags);
     fflush(stderr);
     return 1;
 }

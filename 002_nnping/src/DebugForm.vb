@@ -16,7 +16,9 @@ Public Class DebugForm
             Next
 
             Clipboard.Clear()
-            Clipboard.SetText(sbClipboard.ToString())
+            If sbClipboard.Length > 0 Then
+                Clipboard.SetText(sbClipboard.ToString())
+            End If
             List.SelectedItems.Clear()
         End If
     End Sub

@@ -6,7 +6,7 @@ Imports System.Runtime.InteropServices
 Public Class NNPingFrm
     Inherits Form
     Private Declare Function sndPlaySound Lib "WINMM.DLL" Alias "sndPlaySoundA" _
-(ByVal lpszSoundName As String, ByVal uFlags As Long) As Long
+(ByVal lpszSoundName As String, ByVal uFlags As Integer) As Integer
     <DllImport("user32.dll", EntryPoint:="FindWindow", CharSet:=CharSet.Auto, SetLastError:=True)> _
     Private Shared Function FindWindow(ByVal lpClassName As String, ByVal lpWindowName As String) _
     As IntPtr
@@ -130,7 +130,7 @@ Public Class NNPingFrm
                                     Next
                                 Next
                             End If
-                            node_table(node_count).reply_address = ""
+                            node_table(node_count).ip_address = ""
                             Dim d As Integer
                             For d = 0 To 3
                                 DataGridView1.Rows(node_count - 1).Cells(d).Value = ""
@@ -283,7 +283,7 @@ Public Class NNPingFrm
         If Len(arg(9)) > 0 Then
             ' "!" is a placeholder meaning "keep the default".
             If arg(9) <> "!" Then
-                ping_interval = Val(arg(9))
+                logging_level = Val(arg(9))
 
             End If
         End If
@@ -430,16 +430,17 @@ Public Class NNPingFrm
             ' 999 is the value LookupState reports as a name-resolution failure.
             newstate(n) = 999
         End Try
+        pingsender.Dispose()
         ' If the node was removed or the table shifted while this ping was in flight, this slot
         ' now holds another address or "". The result is then dropped so it is not applied to the
         ' wrong node.
         If old_ip_address = node_table(n).ip_address Then
             If newstate(n) = 0 Then
-                statusline = DataGridView1.Rows(n - 1).Cells(2).Value & "!"
+                statusline = GetCell(n - 1, 2) & "!"
                 SetCell(n - 1, 3, reply(n).RoundtripTime.ToString & "ms")
                 node_table(n).reply_address = reply(n).Address.ToString
             Else
-                statusline = DataGridView1.Rows(n - 1).Cells(2).Value & "."
+                statusline = GetCell(n - 1, 2) & "."
                 SetCell(n - 1, 3, "--ms")
                 node_table(n).reply_address = ""
             End If
@@ -735,6 +736,17 @@ Public Class NNPingFrm
         End If
     End Sub
 
+    ''' <summary>
+    ''' Reads one grid cell on the UI thread, like SetCell: even a read of Rows(row) can change
+    ''' the grid's row collection.
+    ''' </summary>
+    Public Function GetCell(ByVal row As Integer, ByVal column As Integer) As Object
+        If DataGridView1.InvokeRequired Then
+            Return Me.Invoke(New Func(Of Integer, Integer, Object)(AddressOf GetCell), New Object() {row, column})
+        End If
+        Return DataGridView1.Rows(row).Cells(column).Value
+    End Function
+
     Public Sub Logg(ByVal s As String)
         ' This is called from ping threads, so it is marshalled onto the UI thread through Invoke.
         If LoggLst.InvokeRequired Then
@@ -766,7 +778,9 @@ Public Class NNPingFrm
             Next
 
             Clipboard.Clear()
-            Clipboard.SetText(sb.ToString)
+            If sb.Length > 0 Then
+                Clipboard.SetText(sb.ToString)
+            End If
 
             LoggLst.SelectedItems.Clear()
         End If

@@ -32,7 +32,7 @@ Public Class receive
     Private Const SND_NODEFAULT As Integer = 2
     Private Const SND_LOOP As Integer = 8
     Private Const SND_NOSTOP As Integer = 16
-    Private Declare Function sndPlaySound Lib "WINMM.DLL" Alias "sndPlaySoundA" (ByVal lpszSoundName As String, ByVal uFlags As Long) As Long
+    Private Declare Function sndPlaySound Lib "WINMM.DLL" Alias "sndPlaySoundA" (ByVal lpszSoundName As String, ByVal uFlags As Integer) As Integer
     Dim wflags As Long
     Private Declare Auto Function FindWindow Lib "user32.dll" (ByVal lpClassName As String, _
                                 ByVal lpWindowName As String) As IntPtr
@@ -108,7 +108,7 @@ Public Class receive
                                     Next
                                 Next
                             End If
-                            node_table(node_count).reply_address = ""
+                            node_table(node_count).ip_address = ""
                             For k As Integer = 0 To 3
                                 DataGridView1.Rows(node_count - 1).Cells(k).Value = ""
                             Next
@@ -185,6 +185,7 @@ Public Class receive
     End Sub
 
     Delegate Sub loggCallback(ByVal dvalue As String)
+    Delegate Sub cellCallback(ByVal row As Integer, ByVal column As Integer, ByVal value As String)
 
     Private Sub send_message(ByRef a As String, ByVal hwnd As Integer)
         Dim b As Integer
@@ -421,6 +422,7 @@ Public Class receive
             ' a failed ping.
             newstate(j) = 999
         End Try
+        ping_sender.Dispose()
 
         ' If the slot was removed or refilled while Send was blocking, ip_address no longer
         ' matches and the result is dropped, so it cannot land on another node's row. lock(j) is
@@ -430,21 +432,21 @@ Public Class receive
             If newstate(j) = 0 Then                 'found a good node. UP. update result.
                 ' The Status cell is a history with one character per ping, "!" for success and
                 ' "." for failure, trimmed to the latest 60.
-                tempstring = DataGridView1.Rows(j - 1).Cells(2).Value & "!"
-                DataGridView1.Rows(j - 1).Cells(3).Value = reply(j).RoundtripTime.ToString & "ms"
+                tempstring = getcell(j - 1, 2) & "!"
+                setcell(j - 1, 3, reply(j).RoundtripTime.ToString & "ms")
                 node_table(j).reply_address = reply(j).Address.ToString
 
             Else
-                tempstring = DataGridView1.Rows(j - 1).Cells(2).Value & "."
-                DataGridView1.Rows(j - 1).Cells(3).Value = "--ms"
+                tempstring = getcell(j - 1, 2) & "."
+                setcell(j - 1, 3, "--ms")
                 node_table(j).reply_address = ""
             End If
             If Len(tempstring) > 60 Then
                 tempstring = Microsoft.VisualBasic.Right$(tempstring, 60)
             End If
-            DataGridView1.Rows(j - 1).Cells(2).Value = tempstring
+            setcell(j - 1, 2, tempstring)
             If node_table(j).reply_address <> "" Then
-                DataGridView1.Rows(j - 1).Cells(1).Value = node_table(j).reply_address
+                setcell(j - 1, 1, node_table(j).reply_address)
             End If
 
             log_result = ""
@@ -770,6 +772,25 @@ Public Class receive
         End If
     End Sub
 
+    ''' <summary>
+    ''' Grid cells are set and read on the UI thread, like logg, because pingthread runs on worker
+    ''' threads.
+    ''' </summary>
+    Public Sub setcell(ByVal row As Integer, ByVal column As Integer, ByVal value As String)
+        If DataGridView1.InvokeRequired Then
+            Me.Invoke(New cellCallback(AddressOf setcell), New Object() {row, column, value})
+        Else
+            DataGridView1.Rows(row).Cells(column).Value = value
+        End If
+    End Sub
+
+    Public Function getcell(ByVal row As Integer, ByVal column As Integer) As Object
+        If DataGridView1.InvokeRequired Then
+            Return Me.Invoke(New Func(Of Integer, Integer, Object)(AddressOf getcell), New Object() {row, column})
+        End If
+        Return DataGridView1.Rows(row).Cells(column).Value
+    End Function
+
     Private Sub lst_logg_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles lst_logg.KeyPress
         Dim str As Object
         Dim result As New StringBuilder()
@@ -782,7 +803,9 @@ Public Class receive
                 result.Append(Chr(10))
             Next
             Clipboard.Clear()
-            Clipboard.SetText(result.ToString)
+            If result.Length > 0 Then
+                Clipboard.SetText(result.ToString)
+            End If
             lst_logg.SelectedItems.Clear()
 
         End If

@@ -36,6 +36,15 @@ Public Class NNPingJobTests
     End Sub
 
     <Fact>
+    Public Sub N2_LoggingLevelOnTheCommandLineLeavesTheOneSecondInterval()
+        Using run As New NNPingRun(Node & " auto 5")
+            run.WaitFor(Function() run.Shown("row:").Exists(Function(r) r.StartsWith("127.0.0.1|127.0.0.1|!|")), "the first reply")
+            Threading.Thread.Sleep(2500)
+            Assert.Matches("^127\.0\.0\.1\|127\.0\.0\.1\|!{2,4}\|", run.Shown("row:")(0))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub N3_NodeThatStopsAnsweringStepsDownAndComesBackUp()
         Using ns As New Namespaced("nnping3"), run As New NNPingRun("127.0.0.1 200 2 up.wav 3 down.wav", netns:="nnping3")
             run.WaitFor(Function() Has(NNPingRun.Copy(run.Received), "N 1 127.0.0.1 127.0.0.1 1 ! 0"), "up")
@@ -102,6 +111,9 @@ Public Class NNPingJobTests
             run.WaitFor(Function() Has(run.Shown("clip:"), "WMrx: debugform<CRLF>"), "the debug lines copied")
             run.Press("copylog")
             run.WaitFor(Function() Has(run.Shown("clip:"), "MaxPing=10<CRLF>"), "the log lines copied")
+            ' Ctrl+C with nothing selected copies nothing, in either list, and does not throw.
+            run.Press("copynothing")
+            run.WaitFor(Function() run.Shown("clip:").Contains(""), "the empty copies")
             run.Press("clear")
             run.WaitFor(Function() Not Has(run.Shown("debug:"), "WMrx"), "the debug window cleared")
         End Using

@@ -1,6 +1,7 @@
 ' Test helper: runs NNPing's own start (My.Application with NNPingFrm as the main form) with this
 ' process's command line, and every 200 ms writes what its windows show to the file named by
-' NNPING_PROBE. Lines in that file name + ".cmd" press Ctrl+C in a list or the debug window's Clear.
+' NNPING_PROBE. Lines in that file name + ".cmd" press Ctrl+C in a list (with all or no lines
+' selected) or the debug window's Clear.
 Imports System.Drawing
 Imports System.IO
 Imports System.Reflection
@@ -29,9 +30,9 @@ Module Probe
         Return Nothing
     End Function
 
-    Private Sub PressCtrlC(ByVal list As ListBox)
+    Private Sub PressCtrlC(ByVal list As ListBox, Optional ByVal selectAll As Boolean = True)
         For i As Integer = 0 To list.Items.Count - 1
-            list.SetSelected(i, True)
+            list.SetSelected(i, selectAll)
         Next
         GetType(Control).GetMethod("OnKeyPress", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(list, New Object() {New KeyPressEventArgs(Chr(3))})
     End Sub
@@ -46,6 +47,9 @@ Module Probe
                 Select Case command
                     Case "copylog" : PressCtrlC(CType(main.Controls("LoggLst"), ListBox))
                     Case "copydebug" : PressCtrlC(CType(debug.Controls("List"), ListBox))
+                    Case "copynothing"
+                        PressCtrlC(CType(debug.Controls("List"), ListBox), False)
+                        PressCtrlC(CType(main.Controls("LoggLst"), ListBox), False)
                     Case "clear" : CType(debug.Controls("ClearBtn"), Button).PerformClick()
                 End Select
             Next
