@@ -67,6 +67,8 @@ Partial Public Class LicenseMgrForm
                     n = n + 1
                     If InStr(2, remaining, Chr(34)) < Len(remaining) Then
                         remaining = Mid(remaining, InStr(2, remaining, Chr(34)) + 1)
+                        ' The separator right after the closing quote ends the part, as in "a;b";c.
+                        If Strings.Left(remaining, Len(seperater)) = seperater Then remaining = Mid(remaining, Len(seperater) + 1)
                     Else
                         remaining = ""
                     End If

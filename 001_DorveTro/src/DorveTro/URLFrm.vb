@@ -39,8 +39,10 @@ Public Class URLFrm
 	End Sub
 
 	Private Sub CopyBtn_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CopyBtn.Click
-		' Clipboard.SetText throws on empty text, so Copy needs a non-empty URL.
-		Clipboard.SetText(URLTxt.Text)
+		' Clipboard.SetText throws on empty text, so an empty URL copies nothing.
+		If URLTxt.Text <> "" Then
+			Clipboard.SetText(URLTxt.Text)
+		End If
 	End Sub
 End Class
 End Namespace
