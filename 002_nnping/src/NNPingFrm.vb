@@ -57,7 +57,6 @@ Public Class NNPingFrm
     Dim state_transition_down As Integer
     Dim state_dead As Integer
     Public Delegate Sub loggCallback([dvalue] As String)
-    Public Delegate Sub cellCallback(ByVal row As Integer, ByVal column As Integer, ByVal value As String)
 
     Private WithEvents BS As New BuildString
     Protected Overrides Sub WndProc(ByRef m As System.Windows.Forms.Message)
@@ -436,12 +435,12 @@ Public Class NNPingFrm
         ' wrong node.
         If old_ip_address = node_table(n).ip_address Then
             If newstate(n) = 0 Then
-                statusline = GetCell(n - 1, 2) & "!"
-                SetCell(n - 1, 3, reply(n).RoundtripTime.ToString & "ms")
+                statusline = GetCell(DataGridView1, n - 1, 2) & "!"
+                SetCell(DataGridView1, n - 1, 3, reply(n).RoundtripTime.ToString & "ms")
                 node_table(n).reply_address = reply(n).Address.ToString
             Else
-                statusline = GetCell(n - 1, 2) & "."
-                SetCell(n - 1, 3, "--ms")
+                statusline = GetCell(DataGridView1, n - 1, 2) & "."
+                SetCell(DataGridView1, n - 1, 3, "--ms")
                 node_table(n).reply_address = ""
             End If
             ' The status column is a history with one "!" per reply and one "." per failure,
@@ -449,9 +448,9 @@ Public Class NNPingFrm
             If Len(statusline) > 60 Then
                 statusline = Microsoft.VisualBasic.Right(statusline, 60)
             End If
-            SetCell(n - 1, 2, statusline)
+            SetCell(DataGridView1, n - 1, 2, statusline)
             If node_table(n).reply_address <> "" Then
-                SetCell(n - 1, 1, node_table(n).reply_address)
+                SetCell(DataGridView1, n - 1, 1, node_table(n).reply_address)
             End If
             Reply_meaning = ""
             Reply_meaning = LookupState(newstate(n))
@@ -723,29 +722,6 @@ Public Class NNPingFrm
             external_arg(j) = ""
         Next
     End Sub
-
-    ''' <summary>
-    ''' Sets one grid cell. Ping threads call this, so like Logg it is marshalled onto the UI thread:
-    ''' grid writes from several threads at once corrupt Mono's invalid-region bookkeeping.
-    ''' </summary>
-    Public Sub SetCell(ByVal row As Integer, ByVal column As Integer, ByVal value As String)
-        If DataGridView1.InvokeRequired Then
-            Me.Invoke(New cellCallback(AddressOf SetCell), New Object() {row, column, value})
-        Else
-            DataGridView1.Rows(row).Cells(column).Value = value
-        End If
-    End Sub
-
-    ''' <summary>
-    ''' Reads one grid cell on the UI thread, like SetCell: even a read of Rows(row) can change
-    ''' the grid's row collection.
-    ''' </summary>
-    Public Function GetCell(ByVal row As Integer, ByVal column As Integer) As Object
-        If DataGridView1.InvokeRequired Then
-            Return Me.Invoke(New Func(Of Integer, Integer, Object)(AddressOf GetCell), New Object() {row, column})
-        End If
-        Return DataGridView1.Rows(row).Cells(column).Value
-    End Function
 
     Public Sub Logg(ByVal s As String)
         ' This is called from ping threads, so it is marshalled onto the UI thread through Invoke.

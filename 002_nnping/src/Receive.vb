@@ -185,7 +185,6 @@ Public Class receive
     End Sub
 
     Delegate Sub loggCallback(ByVal dvalue As String)
-    Delegate Sub cellCallback(ByVal row As Integer, ByVal column As Integer, ByVal value As String)
 
     Private Sub send_message(ByRef a As String, ByVal hwnd As Integer)
         Dim b As Integer
@@ -432,21 +431,21 @@ Public Class receive
             If newstate(j) = 0 Then                 'found a good node. UP. update result.
                 ' The Status cell is a history with one character per ping, "!" for success and
                 ' "." for failure, trimmed to the latest 60.
-                tempstring = getcell(j - 1, 2) & "!"
-                setcell(j - 1, 3, reply(j).RoundtripTime.ToString & "ms")
+                tempstring = GetCell(DataGridView1, j - 1, 2) & "!"
+                SetCell(DataGridView1, j - 1, 3, reply(j).RoundtripTime.ToString & "ms")
                 node_table(j).reply_address = reply(j).Address.ToString
 
             Else
-                tempstring = getcell(j - 1, 2) & "."
-                setcell(j - 1, 3, "--ms")
+                tempstring = GetCell(DataGridView1, j - 1, 2) & "."
+                SetCell(DataGridView1, j - 1, 3, "--ms")
                 node_table(j).reply_address = ""
             End If
             If Len(tempstring) > 60 Then
                 tempstring = Microsoft.VisualBasic.Right$(tempstring, 60)
             End If
-            setcell(j - 1, 2, tempstring)
+            SetCell(DataGridView1, j - 1, 2, tempstring)
             If node_table(j).reply_address <> "" Then
-                setcell(j - 1, 1, node_table(j).reply_address)
+                SetCell(DataGridView1, j - 1, 1, node_table(j).reply_address)
             End If
 
             log_result = ""
@@ -771,25 +770,6 @@ Public Class receive
             Me.lst_logg.SelectedIndex = Me.lst_logg.Items.Count - 1
         End If
     End Sub
-
-    ''' <summary>
-    ''' Grid cells are set and read on the UI thread, like logg, because pingthread runs on worker
-    ''' threads.
-    ''' </summary>
-    Public Sub setcell(ByVal row As Integer, ByVal column As Integer, ByVal value As String)
-        If DataGridView1.InvokeRequired Then
-            Me.Invoke(New cellCallback(AddressOf setcell), New Object() {row, column, value})
-        Else
-            DataGridView1.Rows(row).Cells(column).Value = value
-        End If
-    End Sub
-
-    Public Function getcell(ByVal row As Integer, ByVal column As Integer) As Object
-        If DataGridView1.InvokeRequired Then
-            Return Me.Invoke(New Func(Of Integer, Integer, Object)(AddressOf getcell), New Object() {row, column})
-        End If
-        Return DataGridView1.Rows(row).Cells(column).Value
-    End Function
 
     Private Sub lst_logg_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles lst_logg.KeyPress
         Dim str As Object
