@@ -12,7 +12,7 @@ Public Class BuildString
     ''' <summary>
     ''' Called once for each received message. Code 0 ends the string and raises StringOK with it.
     ''' </summary>
-    Public Sub c(ByVal lParam As IntPtr)
+    Public Sub ReceiveChar(ByVal lParam As IntPtr)
         Dim text As String
         If lParam.ToInt32 = 0 Then
             text = received.ToString

@@ -56,7 +56,7 @@ Public Class NNPingFrm
     Dim state_transition_up As Integer
     Dim state_transition_down As Integer
     Dim state_dead As Integer
-    Public Delegate Sub loggCallback([dvalue] As String)
+    Public Delegate Sub loggCallback(dvalue As String)
 
     Private WithEvents BS As New BuildString
     Protected Overrides Sub WndProc(ByRef m As System.Windows.Forms.Message)
@@ -64,7 +64,7 @@ Public Class NNPingFrm
         ' WM_USER messages go to BS and are not passed on to the base window procedure.
         Select Case m.Msg
             Case WM_USER
-                BS.c(m.LParam)
+                BS.ReceiveChar(m.LParam)
                 Return
         End Select
         MyBase.WndProc(m)
@@ -74,7 +74,7 @@ Public Class NNPingFrm
         Dim found As Boolean
         Dim i As Integer
         Dim n As Integer
-        Dim be As Integer
+        Dim retries As Integer
         Dim argn As Integer
         Dim ipaddress As String
         Dim arg(32) As String
@@ -151,7 +151,7 @@ Public Class NNPingFrm
                                 node_table(node_count).hwnd = arg(2)
                                 node_table(node_count).ip_address = ipaddress
                                 node_table(node_count).status = -1
-                                be = Val(arg(5))
+                                retries = Val(arg(5))
                                 ' Retry thresholds scale onto one counter. With up retries 2 and
                                 ' down retries 5, high_water_mark is 10, each reply adds 5
                                 ' (0→5→10) and each failure subtracts 2 (10→8→…→0). So arg(5)
@@ -160,12 +160,12 @@ Public Class NNPingFrm
                                 node_table(node_count).high_water_mark = Val(arg(5)) * Val(arg(7))
                                 ' This works out to arg(7), the step added per reply, so reaching
                                 ' the mark from 0 takes arg(5) replies.
-                                node_table(node_count).up_retries = node_table(node_count).high_water_mark / be
+                                node_table(node_count).up_retries = node_table(node_count).high_water_mark / retries
                                 node_table(node_count).up_wav = QuoteStrip(arg(6))
-                                be = Val(arg(7))
+                                retries = Val(arg(7))
                                 ' This works out to arg(5), the step subtracted per failure, so
                                 ' falling from the mark to 0 takes arg(7) failures.
-                                node_table(node_count).down_retries = node_table(node_count).high_water_mark / be
+                                node_table(node_count).down_retries = node_table(node_count).high_water_mark / retries
                                 node_table(node_count).down_wav = QuoteStrip(arg(8))
                                 node_table(node_count).doc = Val(arg(11))
                                 ' The grid shows one row more than the table, its new-row
@@ -218,10 +218,8 @@ Public Class NNPingFrm
     End Sub
 
     Private Sub NNPingFrm_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
-        Dim a As String
-        a = "terminating"
         ' hwnd is the sender handle read from the first command-line token at load time.
-        SendMessage(a, hwnd)
+        SendMessage("terminating", hwnd)
         Application.DoEvents()
     End Sub
 
@@ -309,7 +307,7 @@ Public Class NNPingFrm
         ' the list is touched.
         If Me.InvokeRequired Then
             Dim d As New loggCallback(AddressOf DebugWindow)
-            Me.Invoke(d, New Object() {(s)})
+            Me.Invoke(d, New Object() {s})
         Else
             ' The list is cleared past 30000 entries. Selecting the last item keeps the newest
             ' line in view.
@@ -325,8 +323,7 @@ Public Class NNPingFrm
     Public Function PlayWav(ByVal soundname As String) As Long
         Dim filename As String
         Dim a As Long
-        ' 19 is SND_ASYNC + SND_NODEFAULT + SND_NOSTOP from the constants above.
-        wflags = 19
+        wflags = SND_ASYNC Or SND_NODEFAULT Or SND_NOSTOP
         ' A name with a drive letter or a leading backslash is used as given. Any other name is
         ' taken relative to the application's base directory.
         If Mid(soundname, 2, 1) = ":" Or Microsoft.VisualBasic.Left(soundname, 1) = "\" Then
@@ -344,7 +341,7 @@ Public Class NNPingFrm
         Return a
     End Function
 
-    Private Sub Timer1_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles PingTimer.Tick
+    Private Sub PingTimer_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles PingTimer.Tick
         Dim i As Integer
         Dim icon_status As Integer
         ' The timer stays off for the whole tick because DoEvents below could otherwise dispatch
@@ -423,7 +420,7 @@ Public Class NNPingFrm
         Try
             reply(n) = pingsender.Send(node_table(n).ip_address, timeout, pingbuffer, options)
             ' Success is status 0. Every other value counts as down.
-            newstate(n) = CInt(reply(n).Status)
+            newstate(n) = reply(n).Status
         Catch
             DebugWindow("Pingsender.send failed with exception.")
             ' 999 is the value LookupState reports as a name-resolution failure.
@@ -452,7 +449,6 @@ Public Class NNPingFrm
             If node_table(n).reply_address <> "" Then
                 SetCell(DataGridView1, n - 1, 1, node_table(n).reply_address)
             End If
-            Reply_meaning = ""
             Reply_meaning = LookupState(newstate(n))
 
             If node_table(n).status <> newstate(n) Then
@@ -560,46 +556,46 @@ Public Class NNPingFrm
     Public Function LookupState(ByRef state As Integer) As String
         Dim Reply_meaning As String
         Select Case state
-            Case 0
+            Case IPStatus.Success
                 Reply_meaning = " up"
-            Case 11010
+            Case IPStatus.TimedOut
                 Reply_meaning = " down. Request Timed Out"
             Case 11001
                 Reply_meaning = " down. Buffer Too Small"
-            Case 11002
+            Case IPStatus.DestinationNetworkUnreachable
                 Reply_meaning = " down. Destination Net Unreachable"
-            Case 11003
+            Case IPStatus.DestinationHostUnreachable
                 Reply_meaning = " down. Destination Host Unreachable"
-            Case 11004
+            Case IPStatus.DestinationProtocolUnreachable
                 Reply_meaning = " down. Destination Protocol Unreachable"
 
-            Case 11005
+            Case IPStatus.DestinationPortUnreachable
                 Reply_meaning = " down. Destination Port Unreachable"
-            Case 11006
+            Case IPStatus.NoResources
                 Reply_meaning = " down. No Resources"
-            Case 11007
+            Case IPStatus.BadOption
                 Reply_meaning = " down. Bad Option"
-            Case 11008
+            Case IPStatus.HardwareError
                 Reply_meaning = " down. Hardware Error"
-            Case 11009
+            Case IPStatus.PacketTooBig
                 Reply_meaning = " down. Packet Too Big"
             Case 11011
                 Reply_meaning = " down. Bad Request"
 
-            Case 11012
+            Case IPStatus.BadRoute
                 Reply_meaning = " down. Bad Route"
-            Case 11013
+            Case IPStatus.TtlExpired
                 Reply_meaning = " down. TimeToLive Expired Transit"
-            Case 11014
+            Case IPStatus.TtlReassemblyTimeExceeded
                 Reply_meaning = " down. TimeToLive Expired Reassembly"
-            Case 11015
+            Case IPStatus.ParameterProblem
                 Reply_meaning = " down. Parameter Problem"
-            Case 11016
+            Case IPStatus.SourceQuench
                 Reply_meaning = " down. Source Quench"
             Case 11017
                 Reply_meaning = " down. Option Too Big"
 
-            Case 11018
+            Case IPStatus.BadDestination
                 Reply_meaning = " down. Bad Destination"
             Case 11032
                 Reply_meaning = " down. Negotiating IPSEC"
@@ -727,7 +723,7 @@ Public Class NNPingFrm
         ' This is called from ping threads, so it is marshalled onto the UI thread through Invoke.
         If LoggLst.InvokeRequired Then
             Dim d As New loggCallback(AddressOf Logg)
-            Me.Invoke(d, New Object() {(s)})
+            Me.Invoke(d, New Object() {s})
         Else
             If LoggLst.Items.Count > 30000 Then
                 LoggLst.Items.Clear()

@@ -405,7 +405,7 @@ Public Class receive
         local_log = DateTime.Now.ToString
         b = -1
 
-        Dim up_wav As String = ""
+        Dim wav As String = ""
 
         'Call ping sender with provided parapeters and get the status of inquired computer.
         j = param
@@ -448,7 +448,6 @@ Public Class receive
                 SetCell(DataGridView1, j - 1, 1, node_table(j).reply_address)
             End If
 
-            log_result = ""
             log_result = lookup_state(newstate(j))                       'create translation of the present status for logging purposes.
 
             If node_table(j).status <> newstate(j) Then
@@ -497,7 +496,7 @@ Public Class receive
                         node_table(j).retry_counter = node_table(j).high_water_mark      'clamp at high_water_mark
                         If node_table(j).last_notified_state = 0 Then
                             node_table(j).last_notified_state = 100
-                            up_wav = node_table(j).up_wav
+                            wav = node_table(j).up_wav
                             If (logging_level And 4) <> 0 Then
                                 logg(local_log & ". Node " & node_table(j).ip_address & " is up.")
                             End If
@@ -525,7 +524,7 @@ Public Class receive
 
                         If node_table(j).last_notified_state = 100 Then         'announce node is down on backing off from up state.
                             node_table(j).last_notified_state = 0
-                            up_wav = node_table(j).down_wav
+                            wav = node_table(j).down_wav
                             If (logging_level And 4) <> 0 Then
                                 logg(local_log & ". Node " & node_table(j).ip_address & " is " & log_result)
                             End If
@@ -545,9 +544,9 @@ Public Class receive
                 send_message("Node " & node_table(j).ip_address & " " & node_table(j).reply_address & " changed state to " & b.ToString, node_table(j).hwnd)
             End If
 
-            If up_wav <> "" Then
+            If wav <> "" Then
                 debugwindow("Playing wav file")
-                playwav(up_wav)
+                playwav(wav)
             End If
 
             ' Saved last, because the -1 and change checks above need the previous value.
@@ -822,7 +821,7 @@ Public Class receive
             ' base handler.
             Case 1024
                 '****** We recieved a String ********
-                BS.c(m.LParam)
+                BS.ReceiveChar(m.LParam)
 
             Case Else
                 'Default Execute a WndProc

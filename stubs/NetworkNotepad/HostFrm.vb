@@ -24,7 +24,7 @@ Public Class HostFrm
 
     Protected Overrides Sub WndProc(ByRef m As System.Windows.Forms.Message)
         If m.Msg = WM_USER Then
-            BS.c(m.LParam)
+            BS.ReceiveChar(m.LParam)
             Return
         End If
         MyBase.WndProc(m)
