@@ -31,7 +31,7 @@ Partial Public Class LicenseMgrForm
         Dim orgname_str As String = Replace(Orgname_txt.Text, "~", "")
 
         ' The ID must be exactly 24 characters and contain no "~", because "~" separates the
-        ' fields in the text that CopyBtn_Click builds.
+        ' fields in the text that CopyAllBtn_Click builds.
         If Len(hardware_str) <> 24 Or InStr(hardware_str, "~") > 0 Then
             MessageBox.Show(LoadResstring(20), "Fabrikam", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Exit Sub
@@ -70,9 +70,9 @@ Partial Public Class LicenseMgrForm
     End Sub
 
 
-    Private Sub CopyBtn_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CopyAllBtn.Click
+    Private Sub CopyAllBtn_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CopyAllBtn.Click
 
-        Dim redmine_str As String
+        Dim clipboard_str As String
         Dim mgr_data As String
 
         Dim hardware_id_val = hardware_id_txt.Text
@@ -98,30 +98,30 @@ Partial Public Class LicenseMgrForm
 
         ' Each field is written as label~value~. For example, the name "Ann" with an empty
         ' organisation gives "<text 3>~Ann~<text 4>~~".
-        redmine_str = Module1.LoadResstring(3) & "~" & Username_txt.Text & "~"
-        redmine_str = redmine_str & Module1.LoadResstring(4) & "~" & Orgname_txt.Text & "~"
-        redmine_str = redmine_str & Module1.LoadResstring(5) & "~" & hardware_id_txt.Text & "~"
-        redmine_str = redmine_str & Module1.LoadResstring(6) & "~" & mgr_data & "~"
+        clipboard_str = Module1.LoadResstring(3) & "~" & Username_txt.Text & "~"
+        clipboard_str = clipboard_str & Module1.LoadResstring(4) & "~" & Orgname_txt.Text & "~"
+        clipboard_str = clipboard_str & Module1.LoadResstring(5) & "~" & hardware_id_txt.Text & "~"
+        clipboard_str = clipboard_str & Module1.LoadResstring(6) & "~" & mgr_data & "~"
 
         ' The confirmation code field is added only when a code exists, so the number of fields
         ' can change.
         If Len(confirmation_code) > 0 Then
-            redmine_str = redmine_str & Module1.LoadResstring(47) & "~" & confirmation_code & "~"
+            clipboard_str = clipboard_str & Module1.LoadResstring(47) & "~" & confirmation_code & "~"
         End If
 
-        redmine_str = redmine_str & ""
+        clipboard_str = clipboard_str & ""
         ' The serial number is always the last field.
-        redmine_str = redmine_str & "Serial No = " & serialno() & "~"
+        clipboard_str = clipboard_str & "Serial No = " & serialno() & "~"
 
-        Clipboard.SetText(redmine_str)
+        Clipboard.SetText(clipboard_str)
 
     End Sub
     Private Sub AboutToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menu_about.Click
         MessageBox.Show("" & ver, "Fabrikam", MessageBoxButtons.OK, MessageBoxIcon.Information)
     End Sub
     ''' <summary>
-    ''' Label1 to Label4 use texts 3 to 6, the same texts CopyBtn_Click uses as field labels, so the
-    ''' copied labels match the form.
+    ''' The four field labels use texts 3 to 6, the same texts CopyAllBtn_Click uses as field labels,
+    ''' so the copied labels match the form.
     ''' </summary>
     Public Sub Internationalise()
         Me.Text = Replace(Module1.LoadResstring(1), "", "")
@@ -180,7 +180,7 @@ Partial Public Class LicenseMgrForm
         PopulateFile1(GetNetworkNotepadUserApplicationDataFolder(), "*.notepad")
     End Sub
 
-    Private Sub ToolStripMenuItem1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menu_open_folder.Click
+    Private Sub OpenFolderToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menu_open_folder.Click
         System.Diagnostics.Process.Start(AppDomain.CurrentDomain.BaseDirectory)
     End Sub
 End Class
